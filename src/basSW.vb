@@ -17,6 +17,18 @@ Module basSW
 
     Dim LIC_TypeString As String
 
+    Friend Enum LIC_RegEnum
+        NotReg
+        Pro
+        Std
+        SDK
+        Time
+    End Enum
+
+    Friend LIC_Reg As LIC_RegEnum = LIC_RegEnum.NotReg
+    Friend LIC_RegStr As String = ""
+    Friend SW_Prefs As New Hashtable
+
     Friend Function SW_InitSDK(ByVal regcode As String) As Boolean
         Return LIC_Init(regcode, New String() {"P"})
     End Function
@@ -133,6 +145,8 @@ Module basSW
 NewDate:
         Try
             key.SetValue(regname, Format(Now, "yyyy-MM-dd"))
+            ' SW_PrefsSave writes back every value of this key on exit, so its copy follows.
+            SW_Prefs.Item(regname) = key.GetValue(regname)
         Catch ex As Exception
         End Try
         ' A missing or unreadable date is stamped with today and reports 0, so the first check
@@ -157,6 +171,7 @@ NewDate:
             ' The date is stamped only when a reply arrives, so a failed request is retried on the
             ' next start.
             key.SetValue("AutoUpdateDate", Format(Now, "yyyy-MM-dd"))
+            SW_Prefs.Item("AutoUpdateDate") = key.GetValue("AutoUpdateDate")
         Catch ex As Exception
         End Try
     End Sub

@@ -102,4 +102,86 @@ Module basSWLang
     End Sub
 
 
+    ' The built-in English text of every ID the program reads.
+    Friend Sub SW_LangLoadDefault(ByVal table As Hashtable)
+        table("lang_code") = "en"
+        table("btnOK") = "OK"
+        table("btnCancel") = "Cancel"
+
+        table("frmRegister_RegFailed") = "The registration code is not valid."
+        table("frmRegister_RegOk") = "Thank you for registering."
+        table("frmRegister_ConfirmRem") = "Remove the registration from this computer?"
+        table("frmRegister_Removed") = "The registration has been removed."
+
+        table("frmMain_mnuRegistration") = "&Registration"
+        table("frmMain_mnuRegister") = "Register..."
+        table("frmMain_mnuRemoveReg") = "Remove Registration"
+        table("frmMain_RegPrompt") = "Enter your registration code:"
+        table("frmMain_lblSample") = "Sample value:"
+        table("frmMain_btnAddField") = "Add Field"
+        table("frmMain_NewField") = "Field%1%"
+
+        table("frmSWSplash") = "Unregistered Version"
+        table("frmSWSplash_WebSite") = "Web site: %1%"
+        table("frmSWSplash_Order") = "Order a license:"
+        table("frmSWSplash_Support") = "Support: %1%"
+
+        table("frmEditFormula") = "Formula: %1%"
+
+        table("iwiBase_Field_FieldProp") = "Field Properties: %1%"
+        table("iwiText_Field_CatField") = "Field"
+        table("iwiText_Field_CatDelimited") = "Delimited"
+        ' A category captioned as one of its rows (such as "Formula") hides that category in Mono's
+        ' PropertyGrid.
+        table("iwiText_Field_CatFormula") = "Calculation"
+        table("iwiText_Field_CatPosition") = "Position"
+
+        table("FormulaEvalEnum_OnAppendLast") = "On Append, after the other fields"
+        table("FormulaEvalEnum_OnAppendFirst") = "On Append, before the other fields"
+        table("FormulaEvalEnum_OnLoadLast") = "On Load, after the other fields"
+        table("FormulaEvalEnum_OnLoadFirst") = "On Load, before the other fields"
+
+        table("propFieldName") = "Field Name"
+        table("propFieldNameHelp") = "The name of the field in the table."
+        table("propConvType") = "Conversion Type"
+        table("propConvTypeHelp") = "How the imported text is converted."
+        table("propConvMethod") = "Conversion Method"
+        table("propConvMethodHelp") = "The setting of the conversion type."
+        table("propDefaultValue") = "Default Value"
+        table("propDefaultValueHelp") = "The value used when the imported text is empty."
+        table("propSkip") = "Skip"
+        table("propSkipHelp") = "The field is not imported."
+        table("propDataType") = "Data Type"
+        table("propDataTypeHelp") = "The type of the field in the table."
+        table("propUpdateKey") = "Update Key"
+        table("propUpdateKeyHelp") = "The field identifies the record to update."
+        table("propRepeatEmpty") = "Repeat Empty"
+        table("propRepeatEmptyHelp") = "An empty value repeats the value of the record before."
+        table("propRepeatNoImport") = "Repeat No Import"
+        table("propRepeatNoImportHelp") = "A record whose only values are repeated is not imported."
+        table("propDelimFieldNo") = "Delimited Field No"
+        table("propDelimFieldNoHelp") = "The number of the delimited field to take, 0 for none."
+        table("propDelimiter") = "Delimiter"
+        table("propDelimiterHelp") = "The character between the delimited fields."
+        table("propDelimTextQual") = "Text Qualifier"
+        table("propDelimTextQualHelp") = "The character around a delimited text."
+        table("propFormulaName") = "Formula Name"
+        table("propFormulaNameHelp") = "The name of the field in formulas."
+        table("propFormula") = "Formula"
+        table("propFormulaHelp") = "The formula that gives the value of the field."
+        table("propFormulaEval") = "Formula Evaluation"
+        table("propFormulaEvalHelp") = "When the formula is evaluated."
+        table("propColumnNo") = "Column Number"
+        table("propColumnNoHelp") = "The column of the field."
+        table("propMarkerNo") = "Marker Number"
+        table("propMarkerNoHelp") = "The marker the position counts from."
+        table("propLine") = "Line"
+        table("propLineHelp") = "The line of the field, counted from the marker."
+        table("propStart") = "Start"
+        table("propStartHelp") = "The first character of the field."
+        table("propLength") = "Length"
+        table("propLengthHelp") = "The number of characters of the field."
+    End Sub
+
+
 End Module

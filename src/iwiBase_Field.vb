@@ -127,7 +127,7 @@ Partial Public MustInherit Class iwiBase_Field
         PropertyBag_Build(New PropertySpec("RepeatEmpty", g_Text("propRepeatEmpty"), GetType(System.Boolean), , g_Text("propRepeatEmptyHelp"), False))
         PropertyBag_Build(New PropertySpec("RepeatNoImport", g_Text("propRepeatNoImport"), GetType(System.Boolean), , g_Text("propRepeatNoImportHelp"), False))
 
-        PropertyBag_Build(New PropertySpec("DelimFieldNo", g_Text("propDelimFieldNo"), GetType(System.Integer), , g_Text("propDelimFieldNoHelp"), 0))
+        PropertyBag_Build(New PropertySpec("DelimFieldNo", g_Text("propDelimFieldNo"), GetType(System.Int32), , g_Text("propDelimFieldNoHelp"), 0))
         ps = New PropertySpec("Delimiter", g_Text("propDelimiter"), GetType(System.String), , g_Text("propDelimiterHelp"))
         PropertyBag_Build(ps.Combo_Setup(Split("{TAB};{SPACE};,;{NEWLINE};Or enter own...", ";")))
         ps = New PropertySpec("DelimTextQual", g_Text("propDelimTextQual"), GetType(System.String), , g_Text("propDelimTextQualHelp"))
@@ -146,11 +146,11 @@ Partial Public MustInherit Class iwiBase_Field
         ps = New PropertySpec("FormulaEval", g_Text("propFormulaEval"), GetType(System.String), , g_Text("propFormulaEvalHelp"), FormulaEval_EHash()(FormulaEvalEnum.OnAppendLast))
         PropertyBag_Build(ps.ComboList_Setup(FormulaEval_EHash))
 
-        PropertyBag_Build(New PropertySpec("ColumnNumber", g_Text("propColumnNo"), GetType(System.Integer), , g_Text("propColumnNoHelp"), 0))
-        PropertyBag_Build(New PropertySpec("MarkerNo", g_Text("propMarkerNo"), GetType(System.Integer), , g_Text("propMarkerNoHelp"), 0))
-        PropertyBag_Build(New PropertySpec("Line", g_Text("propLine"), GetType(System.Integer), , g_Text("propLineHelp"), 0))
-        PropertyBag_Build(New PropertySpec("Start", g_Text("propStart"), GetType(System.Integer), , g_Text("propStartHelp"), 1))
-        PropertyBag_Build(New PropertySpec("Length", g_Text("propLength"), GetType(System.Integer), , g_Text("propLengthHelp"), 1))
+        PropertyBag_Build(New PropertySpec("ColumnNumber", g_Text("propColumnNo"), GetType(System.Int32), , g_Text("propColumnNoHelp"), 0))
+        PropertyBag_Build(New PropertySpec("MarkerNo", g_Text("propMarkerNo"), GetType(System.Int32), , g_Text("propMarkerNoHelp"), 0))
+        PropertyBag_Build(New PropertySpec("Line", g_Text("propLine"), GetType(System.Int32), , g_Text("propLineHelp"), 0))
+        PropertyBag_Build(New PropertySpec("Start", g_Text("propStart"), GetType(System.Int32), , g_Text("propStartHelp"), 1))
+        PropertyBag_Build(New PropertySpec("Length", g_Text("propLength"), GetType(System.Int32), , g_Text("propLengthHelp"), 1))
     End Sub
     Private m_PropertyBag_Specs As Hashtable
 
