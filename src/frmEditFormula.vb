@@ -2,8 +2,8 @@
 Friend Class frmEditFormula
     Inherits Form
 
-    Friend ReadOnly txtFormula As New TextBox With {.Multiline = True, .AcceptsReturn = True, .AcceptsTab = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill}
-    Friend ReadOnly btnOK As New Button With {.Text = g_Text("btnOK"), .DialogResult = DialogResult.OK}
+    Private ReadOnly txtFormula As New TextBox With {.Multiline = True, .AcceptsReturn = True, .AcceptsTab = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill}
+    Private ReadOnly btnOK As New Button With {.Text = g_Text("btnOK"), .DialogResult = DialogResult.OK}
     Private ReadOnly btnCancel As New Button With {.Text = g_Text("btnCancel"), .DialogResult = DialogResult.Cancel}
 
     Friend Sub New()
