@@ -2,7 +2,7 @@
 Friend Class frmMain
     Inherits Form
 
-    Friend ReadOnly txtSample As New TextBox With {.Width = 200}
+    Private ReadOnly txtSample As New TextBox With {.Width = 200}
     Friend ReadOnly lstFields As New ListBox With {.Dock = DockStyle.Left, .Width = 160, .DisplayMember = "Name"}
     Friend ReadOnly lblField As New Label With {.Dock = DockStyle.Top, .Height = 24, .TextAlign = ContentAlignment.MiddleLeft}
     Friend ReadOnly grdField As New PropertyGrid With {.Dock = DockStyle.Fill}
