@@ -28,7 +28,7 @@ Module basSWLang
 		If m_Text.Contains(name) Then
 			Dim temp As String = CStr(m_Text(name))
 			Dim i As Integer
-			For i = 0 To args.Length
+			For i = 0 To args.Length - 1
                 ' Argument 0 replaces "%1%", argument 1 replaces "%2%", and so on. "File %1%" with
                 ' "a" gives "File a".
                 temp = temp.Replace("%" & i + 1 & "%", args(i).ToString)
@@ -62,7 +62,7 @@ Module basSWLang
             Do
                 Dim line As String = str.ReadLine
                 If line Is Nothing Then Exit Do
-                line.Trim()
+                line = line.Trim()
                 ' Lines shorter than 3 characters and lines starting with "#" are skipped.
                 If line.Length < 3 Then Continue Do
                 If line(0) = "#" Then Continue Do

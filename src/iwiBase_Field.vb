@@ -221,7 +221,7 @@ Partial Public MustInherit Class iwiBase_Field
                     Case ConvTypeEnum.Date
                         m_ConvDateFormat = ""
                         m_DataType = "DateTime"
-                    Case ConvTypeEnum.MultiLine
+                    Case ConvTypeEnum.MultiLine : m_DataType = "Memo"
                     Case ConvTypeEnum.Variable
                         ' Default variables
                         ConvVariableName = "FileName"

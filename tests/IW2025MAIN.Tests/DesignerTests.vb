@@ -57,6 +57,7 @@ Public Class DesignerTests
 
         Row(field, "ConvType").SetValue(Nothing, "Multi Line")
         Assert.Null(Row(field, "ConvMethod"))
+        Assert.Equal("Memo", Row(field, "DataType").GetValue(Nothing))
         Assert.True(Row(field, "ConvType").Converter.GetStandardValuesExclusive())
     End Sub
 
