@@ -572,16 +572,16 @@ Partial Public MustInherit Class iwiBase_Field
     ' -------------------
     Friend Sub DateNumFormat_Guess(ByVal obj As Object)
         Dim c As String
-        Dim tmp As String = ""
-        Dim num(2) As Integer
-        Dim field_len(2) As Integer
+        Dim date_fmt As String = ""
+        Dim field_digits(2) As Integer
+        Dim field_value(2) As Integer
         Dim type_count(2) As Integer
         Dim i, j As Integer
         Dim ok As Boolean
         Dim date_sep As String = ""
-        Dim nfm, dcm As String
-        Dim nfm_pos, date_sep_pos, date_count, fld_count, digit_count, sign1_count, sign2_count, amount_count As Integer
-        Dim fld_start As Integer
+        Dim nfm, group_mark As String
+        Dim nfm_pos, group_pos, group_count, other_count, digit_count, minus_count, plus_count, nfm_count As Integer
+        Dim other_pos As Integer
 
         On Error GoTo vbError
 
@@ -616,11 +616,11 @@ Partial Public MustInherit Class iwiBase_Field
                 c = Mid$(s1, i, 1)
                 If c >= "0" And c <= "9" Or c = " " Then
                     ' Is part of date
-                    num(j) = num(j) + 1
+                    field_digits(j) = field_digits(j) + 1
                     ' A field of more than four digits ends the scan early. That leaves i at or
                     ' below Len(s1), which rejects the date.
-                    If num(j) > 4 Then Exit For
-                    field_len(j) = field_len(j) * 10 + Val(c)
+                    If field_digits(j) > 4 Then Exit For
+                    field_value(j) = field_value(j) * 10 + Val(c)
                 Else
                     ' Is seperator
                     j = j + 1
@@ -644,17 +644,17 @@ Partial Public MustInherit Class iwiBase_Field
                 ' to 12 is M, and 0 rejects. Example: "25/12/2024" gives 25, 12 and 2024, and so
                 ' "DMY".
                 Do While j <= 2
-                    If field_len(j) > 31 Then
-                        tmp = tmp & "Y"
+                    If field_value(j) > 31 Then
+                        date_fmt = date_fmt & "Y"
                         type_count(0) = type_count(0) + 1
                         ' A second year-sized field stops the classing. Because ok stays True,
                         ' only the IsDate test below can still accept the string.
                         If type_count(0) > 1 Then Exit Do
-                    ElseIf field_len(j) > 12 Then
-                        tmp = tmp & "D"
+                    ElseIf field_value(j) > 12 Then
+                        date_fmt = date_fmt & "D"
                         type_count(1) = type_count(1) + 1
-                    ElseIf field_len(j) > 0 Then
-                        tmp = tmp & "M"
+                    ElseIf field_value(j) > 0 Then
+                        date_fmt = date_fmt & "M"
                         type_count(2) = type_count(2) + 1
                     Else
                         ok = False
@@ -669,7 +669,7 @@ Partial Public MustInherit Class iwiBase_Field
                     ' gives "MMY", which is ambiguous and falls through.
                     If type_count(0) = 1 And type_count(1) = 1 And type_count(2) = 1 Then
                         Me.m_ConvType = iwiBase_Field.ConvTypeEnum.Date
-                        Me.m_ConvDateFormat = tmp
+                        Me.m_ConvDateFormat = date_fmt
                         Me.m_DataType = "DateTime"
                         Exit Sub
                     End If
@@ -696,14 +696,14 @@ Partial Public MustInherit Class iwiBase_Field
         If Len(s1) > 0 And Len(s1) <= 14 Then
             ' Formats a known value with the current culture to learn its marks. In "1,234.56" the
             ' sixth character is the fraction mark (nfm) and the second is the group separator
-            ' (dcm). Any other length leaves both blank.
-            dcm = Support.Format(1234.56, "#,###.##")
-            If Len(dcm) = 8 Then
-                nfm = Mid$(dcm, 6, 1)
-                dcm = Mid$(dcm, 2, 1)
+            ' (group_mark). Any other length leaves both blank.
+            group_mark = Support.Format(1234.56, "#,###.##")
+            If Len(group_mark) = 8 Then
+                nfm = Mid$(group_mark, 6, 1)
+                group_mark = Mid$(group_mark, 2, 1)
             Else
                 nfm = ""
-                dcm = ""
+                group_mark = ""
             End If
 
             ' Examine string
@@ -724,35 +724,35 @@ Partial Public MustInherit Class iwiBase_Field
                 ElseIf c = "+" Then
                     ' A sign may appear only first or last, and each sign only once.
                     If (i <> 1) And (i <> Len(s1)) Then Exit For
-                    sign2_count = sign2_count + 1
-                    If sign2_count > 1 Then Exit For
+                    plus_count = plus_count + 1
+                    If plus_count > 1 Then Exit For
                 ElseIf c = "-" Then
                     If (i <> 1) And (i <> Len(s1)) Then Exit For
-                    sign1_count = sign1_count + 1
-                    If sign1_count > 1 Then Exit For
+                    minus_count = minus_count + 1
+                    If minus_count > 1 Then Exit For
                 ElseIf c = nfm Then
-                    amount_count = amount_count + 1
-                    If amount_count > 1 Then Exit For
+                    nfm_count = nfm_count + 1
+                    If nfm_count > 1 Then Exit For
                     nfm_pos = i
-                ElseIf c = dcm Then
-                    date_count = date_count + 1
-                    date_sep_pos = i
+                ElseIf c = group_mark Then
+                    group_count = group_count + 1
+                    group_pos = i
                 Else
                     ' Up to two other characters are tolerated, and only when they are next to
                     ' each other.
-                    fld_count = fld_count + 1
-                    If fld_count > 2 Then Exit For
-                    If fld_start <> 0 And Not fld_start = i - 1 Then Exit For
-                    fld_start = i
+                    other_count = other_count + 1
+                    If other_count > 2 Then Exit For
+                    If other_pos <> 0 And Not other_pos = i - 1 Then Exit For
+                    other_pos = i
                 End If
             Next i
 
             ' Setup numeric format
-            If i > Len(s1) And digit_count > 0 And ((sign1_count <= 0) Or (sign2_count <= 0)) Then
-                If nfm_pos > date_sep_pos Then
+            If i > Len(s1) And digit_count > 0 And ((minus_count <= 0) Or (plus_count <= 0)) Then
+                If nfm_pos > group_pos Then
                     ' Other characters must be fewer than half the length. Len(s1) / 2 is
                     ' floating-point, so for 5 characters the limit is below 2.5.
-                    If fld_count < Len(s1) / 2 Then
+                    If other_count < Len(s1) / 2 Then
                         Me.m_ConvType = iwiBase_Field.ConvTypeEnum.Numeric
                         Me.m_ConvNumberFractionMark = nfm
                         Me.m_DataType = "Double"
