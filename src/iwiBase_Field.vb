@@ -210,7 +210,6 @@ Partial Public MustInherit Class iwiBase_Field
                 ' A new conversion type resets its own conversion setting and picks the matching
                 ' DataType. Any earlier DataType choice is replaced.
                 Me.ConvType = e.Value
-                Dim psx As PropertySpec = m_PropertyBag.Item("ConvMethod")
                 Select Case Me.m_ConvType
                     Case ConvTypeEnum.Text
                         m_ConvTextTrim = True
@@ -506,7 +505,6 @@ Partial Public MustInherit Class iwiBase_Field
     Friend Shared Function GetScriptFieldName(ByVal fieldName As String) As String
         ' Remove invalid characters
         Dim rv As String
-        Dim s As String
         Dim ch As New FixedLengthString(1)
 
         rv = Trim$(fieldName)
@@ -528,9 +526,8 @@ Partial Public MustInherit Class iwiBase_Field
         End If
 
         ' Don't want our reserved word class!
-        s = LCase$(rv)
         ' Compared in lower case, so "Class" becomes "aClass".
-        If s = "class" Then rv = "a" & rv
+        If LCase$(rv) = "class" Then rv = "a" & rv
 
         ' Exit
         Return rv
