@@ -26,7 +26,7 @@ Module basSWLang
 	Friend Function g_Text(ByVal name As String, ByVal ParamArray args() As Object) As String
 		On Error Resume Next
 		If m_Text.Contains(name) Then
-			Dim temp As String = CStr(m_Text(name))
+			Dim temp As String = m_Text(name)
 			Dim i As Integer
 			For i = 0 To args.Length - 1
                 ' Argument 0 replaces "%1%", argument 1 replaces "%2%", and so on. "File %1%" with
@@ -92,11 +92,11 @@ Module basSWLang
 
         Dim sw_iniLangFile As String
         ' "en" adds no path segment, and any other code adds "/" plus the code.
-        sw_iniLangFile = CStr(IIf(igenlog = "en", "", ("/" & igenlog)))
+        sw_iniLangFile = IIf(igenlog = "en", "", ("/" & igenlog))
         SW_WebSite = "vendor.example" & sw_iniLangFile
         SW_SupportURL = String.Format("http://vendor.example/link{0}/support", sw_iniLangFile)
         SW_OrderURL = String.Format("http://vendor.example/link{0}/order", sw_iniLangFile)
-        SW_SupportEmail = CStr(IIf(igenlog = "en", "impwiz@vendor.example", String.Format("{0}-support@vendor.example", igenlog)))
+        SW_SupportEmail = IIf(igenlog = "en", "impwiz@vendor.example", String.Format("{0}-support@vendor.example", igenlog))
 
 
     End Sub

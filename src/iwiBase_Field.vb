@@ -380,7 +380,7 @@ Partial Public MustInherit Class iwiBase_Field
                 ' variable unchanged.
                 Value = UCase$(Trim$(Value))
                 For i As Integer = 0 To m_VariableNames.Length - 1
-                    If UCase$(m_VariableNames(i)) = Value Then Me.m_ConvVariable = CType(i, ConvVariableEnum) : Exit For
+                    If UCase$(m_VariableNames(i)) = Value Then Me.m_ConvVariable = i : Exit For
                 Next
             Catch ex As Exception
             End Try
