@@ -53,14 +53,14 @@ Module basSWLang
 		SW_LangLoadDefault(m_Text)
 
 		Dim inifile As String
-		Dim igenlog As String = "en"
+		Dim langcode As String = "en"
 
 		'load default ini file
 		inifile = System.AppDomain.CurrentDomain.BaseDirectory() & "\" & SW_IniLangFilePREFIX & SW_IniLangFileEXT
         If FileExists(inifile) Then
-            Dim str As StreamReader = New StreamReader(inifile)
+            Dim reader As StreamReader = New StreamReader(inifile)
             Do
-                Dim line As String = str.ReadLine
+                Dim line As String = reader.ReadLine
                 If line Is Nothing Then Exit Do
                 line = line.Trim()
                 ' Lines shorter than 3 characters and lines starting with "#" are skipped.
@@ -82,21 +82,21 @@ Module basSWLang
                 End If
             Loop
 
-            str.Close()
+            reader.Close()
             ' Without a language file the code stays "en".
-            igenlog = g_Text("lang_code").ToLower
+            langcode = g_Text("lang_code").ToLower
         End If
 
 
         SW_DistributorName = "Example Vendor"
 
-        Dim sw_iniLangFile As String
+        Dim langpath As String
         ' "en" adds no path segment, and any other code adds "/" plus the code.
-        sw_iniLangFile = IIf(igenlog = "en", "", ("/" & igenlog))
-        SW_WebSite = "vendor.example" & sw_iniLangFile
-        SW_SupportURL = String.Format("http://vendor.example/link{0}/support", sw_iniLangFile)
-        SW_OrderURL = String.Format("http://vendor.example/link{0}/order", sw_iniLangFile)
-        SW_SupportEmail = IIf(igenlog = "en", "impwiz@vendor.example", String.Format("{0}-support@vendor.example", igenlog))
+        langpath = IIf(langcode = "en", "", ("/" & langcode))
+        SW_WebSite = "vendor.example" & langpath
+        SW_SupportURL = String.Format("http://vendor.example/link{0}/support", langpath)
+        SW_OrderURL = String.Format("http://vendor.example/link{0}/order", langpath)
+        SW_SupportEmail = IIf(langcode = "en", "impwiz@vendor.example", String.Format("{0}-support@vendor.example", langcode))
 
 
     End Sub
