@@ -190,14 +190,14 @@ NewDate:
     Private Sub SW_PrefsDefault()
         ' For Enterprise licenses the auto-update, error and usage options default to off.
         ' Defaults apply only to keys not already present.
-        Dim nocheck As Boolean = Not LIC_IsEnterpriseLicense()
+        Dim autodefault As Boolean = Not LIC_IsEnterpriseLicense()
         If Not SW_Prefs.Contains("DesignFontName") Then SW_Prefs.Item("DesignFontName") = "FixedSys"
         If Not SW_Prefs.Contains("Editor") Then SW_Prefs.Item("Editor") = "notepad.exe ""%1"""
         If Not SW_Prefs.Contains("frmImport_OnCompleteClose") Then SW_PrefBoolSet("frmImport_OnCompleteClose", True)
         If Not SW_Prefs.Contains("frmImport_OnCompleteViewTable") Then SW_PrefBoolSet("frmImport_OnCompleteViewTable", True)
-        If Not SW_Prefs.Contains("AutoUpdate") Then SW_PrefBoolSet("AutoUpdate", nocheck)
-        If Not SW_Prefs.Contains("AutoError") Then SW_PrefBoolSet("AutoError", nocheck)
-        If Not SW_Prefs.Contains("AutoUsage") Then SW_PrefBoolSet("AutoUsage", nocheck)
+        If Not SW_Prefs.Contains("AutoUpdate") Then SW_PrefBoolSet("AutoUpdate", autodefault)
+        If Not SW_Prefs.Contains("AutoError") Then SW_PrefBoolSet("AutoError", autodefault)
+        If Not SW_Prefs.Contains("AutoUsage") Then SW_PrefBoolSet("AutoUsage", autodefault)
         If Not SW_Prefs.Contains("FontName") Then SW_Prefs.Item("FontName") = "Courier New"
         If Not SW_Prefs.Contains("FontSize") Then SW_Prefs.Item("FontSize") = "11"
     End Sub
@@ -418,7 +418,7 @@ NewDate:
         If IW_MsgBx(g_Text("frmRegister_ConfirmRem"), MsgBoxStyle.OkCancel + MsgBoxStyle.DefaultButton2, 0, "", -1) = MsgBoxResult.Ok Then
             LIC_RegDel("RegCode")
             SW_Init()
-            IW_MsgBx(g_Text("frmRegister_Removed"), 0, 0, "", -1)
+            IW_MsgBx(g_Text("frmRegister_Removed"), MsgBoxStyle.OkOnly, 0, "", -1)
             Return True
         End If
         Return False
